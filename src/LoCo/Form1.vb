@@ -21,8 +21,6 @@ Public Class Form1
     Private updateDataHandler As EventHandler
     Private device As GpsDeviceState = Nothing ' GPS hardware state
     Private position As GpsPosition = Nothing ' GPS position
-    ' Transmitted data
-    Private WithEvents Transmitter As New WebBrowser()
     ' Timer for updating position state
     Dim updateinterval
     Dim receivedata() As String
@@ -41,7 +39,7 @@ Public Class Form1
 
         ' Obtain all values of shortest timeout
         Dim batteryTimeOut, externalTimeOut, screenTimeOut As Object
-        Dim key As Microsoft.Win32.RegistryKey = Registry.LocalMachine.OpenSubKey("\SYSTEM\CurrentControlSet\Control\Power")
+        Dim key As Microsoft.Win32.RegistryKey = Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Power")
         batteryTimeOut = key.GetValue("BattPowerOff")
         externalTimeOut = key.GetValue("ExtPowerOff")
         screenTimeOut = key.GetValue("ScreenPowerOff")
@@ -89,12 +87,12 @@ Public Class Form1
             Label4.Text = "Breite:"
             Button2.Text = "GPS Starten"
 
-            If lblGPSStatus.Text = "Position is not beeing sent." Then
-                lblGPSStatus.Text = "Position wird nicht gesendet."
+            If Button1.Text = "Position is not beeing sent." Then
+                Button1.Text = "Position wird nicht gesendet."
             End If
 
-            If lblGPSStatus.Text = "Position is beeing sent..." Then
-                lblGPSStatus.Text = "Position wird gesendet..."
+            If Button1.Text = "Position is beeing sent..." Then
+                Button1.Text = "Position wird gesendet..."
             End If
 
             Label2.Text = "Satelliten Empfang:"
@@ -131,12 +129,12 @@ Public Class Form1
             Label4.Text = "Lat.:"
             Button2.Text = "Start GPS"
 
-            If lblGPSStatus.Text = "Position wird nicht gesendet." Then
-                lblGPSStatus.Text = "Position is not beeing sent."
+            If Button1.Text = "Position wird nicht gesendet." Then
+                Button1.Text = "Position is not beeing sent."
             End If
 
-            If lblGPSStatus.Text = "Position wird gesendet..." Then
-                lblGPSStatus.Text = "Position is beeing sent..."
+            If Button1.Text = "Position wird gesendet..." Then
+                Button1.Text = "Position is beeing sent..."
             End If
 
             Label2.Text = "Satellites:"
@@ -234,10 +232,17 @@ Public Class Form1
     Private Sub UpdTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpdTimer.Tick
 
         'nimmt die Werte der Textcontrols, die sie vorher aus den GPS Status
-        'entnommen hat. Setzt sie zu einem String zusammen, und nimmt gleich
-        'ein WebBrowser-Objekt her, um den String, so als wäre es die URL meiner
-        'Eingabeleiste abzusetzen. Der rest läuft allein.
-        Transmitter.Navigate(New Uri("http://loco.ralvimex.de/updpos.php?userid=" & userid & "&lon=" & longitude & "&lat=" & latitude & "&date=" & datetime & "&gps=" & gpsmodule))
+        'entnommen hat. Setzt sie zu einem String zusammen und schickt ihn
+        'als URL mit einem HttpWebRequest an den Server.
+        Try
+            Dim sourceReq As HttpWebRequest = DirectCast(HttpWebRequest.Create("http://loco.ralvimex.de/updpos.php?userid=" & userid & "&lon=" & longitude & "&lat=" & latitude & "&date=" & datetime & "&gps=" & gpsmodule), HttpWebRequest)
+            Dim sourceRes As HttpWebResponse = DirectCast(sourceReq.GetResponse, HttpWebResponse)
+            Dim reader As StreamReader = New StreamReader(sourceRes.GetResponseStream)
+            reader.ReadToEnd()
+            sourceRes.Close()
+        Catch ex As Exception
+
+        End Try
     End Sub
 
     '# START SENDING POS

@@ -17,7 +17,7 @@ namespace LoCo
     {
         private ImageInformation imageInformation;
         public List<Tests> testResults;
-        private List<SaveOptions> saveFileOptions;
+        internal List<SaveOptions> saveFileOptions;
 
         private void OnFileExitClick(object sender, EventArgs e)
         {

@@ -1,4 +1,5 @@
-using LoCo.Src.FileManagement.SaveFormats.SJPG;
+using static LoCo.Src.FileManagement.SaveFormats.SJPG;
+using LoCo.Src.FileManagement.Help.JPG;
 namespace LoCo.Src.FileManagement
 {
     /// <summary>

@@ -374,11 +374,12 @@ namespace LoCo.Src.FileManagement.OpenFormats
 
 
                         // Symbol F0 is the run of sixteen zeros (ZRL); it carries no value bits,
-                        // so only the position advances.
+                        // so only the position advances: fifteen slots here, the sixteenth (a
+                        // zero already) by the common step at the end of the symbol.
                         if (tempACDC.ToString() == "F0") // sixteen zeros
                         {
 
-                            for (int i = 0; i < 16; i++)
+                            for (int i = 0; i < 15; i++)
                             {
                                 output_matix[block_position] = 0;
                                 block_position++;
