@@ -74,12 +74,12 @@ namespace LoCo.Src.Forms
             // columnHeader_ratioData
             // 
             this.columnHeader_ratioData.Text = "Data compression ratio";
-            this.columnHeader_ratioData.Width = 130;
+            this.columnHeader_ratioData.Width = 150;
             // 
             // columnHeader_ratioFile
             // 
             this.columnHeader_ratioFile.Text = "File compression ratio";
-            this.columnHeader_ratioFile.Width = 120;
+            this.columnHeader_ratioFile.Width = 140;
             // 
             // columnHeader_savings
             // 
