@@ -53,6 +53,22 @@ namespace LoCo.Tests
         }
 
         [Fact]
+        public void StatusBarSize_InTheLargestPowerOf1024()
+        {
+            MethodInfo format = typeof(MainForm).GetMethod("FormatNumber", BindingFlags.NonPublic | BindingFlags.Instance);
+            MainForm form = new MainForm();
+            Func<long, string> text = size => (string)format.Invoke(form, new object[] { size });
+
+            Assert.Equal("0.00 B", text(0));
+            Assert.Equal("1023.00 B", text(1023));
+            Assert.Equal("1.50 kB", text(1536));
+            Assert.Equal("2.00 MB", text(2L << 20));
+            Assert.Equal("1.00 GB", text(1L << 30));
+            Assert.Equal("1.00 N/A", text(1L << 40));
+            form.Dispose();
+        }
+
+        [Fact]
         public void RunTests_TickedVariantsRunAndTheirResultsReachTheMainWindow()
         {
             MainForm main = new MainForm();

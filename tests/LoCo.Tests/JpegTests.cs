@@ -68,18 +68,18 @@ namespace LoCo.Tests
         }
 
         [Fact]
-        public void Save_EachSubsamplingOptimalAndParallelReadsBackThroughOJPG()
+        public void Save_EveryVariantOfTheFilterReadsBackThroughOJPG()
         {
             ImageInformation image = Png("save", Gradient);
-            List<SaveOptions_JPEG> options = new MainForm().saveFileOptions.Cast<SaveOptions_JPEG>()
-                .Where(o => o.qtype == QuantizationTables.Q_type.Q95).ToList();
 
-            foreach (SaveOptions_JPEG option in options)
+            foreach (SaveOptions_JPEG option in new MainForm().saveFileOptions.Cast<SaveOptions_JPEG>())
             {
                 ImageInformation read = SaveAndOpen(image, option);
                 Assert.True(read != null, option.ToString());
                 Assert.Equal(37, read.general.width);
                 Assert.Equal(21, read.general.height);
+                if (option.qtype != QuantizationTables.Q_type.Q95)
+                    continue;
                 double limit = option.subsample == SJPG.chromaSubsampling.subsample_444 ? 3 : 12;
                 Assert.True(MeanError(image.data, read.data) < limit, option + ": " + MeanError(image.data, read.data));
             }
