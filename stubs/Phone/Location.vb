@@ -36,8 +36,12 @@ Namespace Microsoft.WindowsMobile.Samples.Location
         End Sub
 
         Public Function GetDeviceState() As GpsDeviceState
-            If String.IsNullOrEmpty(feed) OrElse Not File.Exists(feed) Then Return New GpsDeviceState("GPS feed: none")
+            If Not HasFeed() Then Return New GpsDeviceState("GPS feed: none")
             Return New GpsDeviceState("GPS feed: " & Path.GetFileName(feed))
+        End Function
+
+        Private Function HasFeed() As Boolean
+            Return Not String.IsNullOrEmpty(feed) AndAlso File.Exists(feed)
         End Function
 
         Private Function Running(ByVal current As Integer) As Boolean
@@ -46,7 +50,7 @@ Namespace Microsoft.WindowsMobile.Samples.Location
 
         Private Sub Replay(ByVal current As Integer)
             RaiseEvent DeviceStateChanged(Me, New DeviceStateChangedEventArgs(GetDeviceState()))
-            If String.IsNullOrEmpty(feed) OrElse Not File.Exists(feed) Then Return
+            If Not HasFeed() Then Return
             Dim lines() As String = File.ReadAllLines(feed)
             If lines.Length = 0 Then Return
             Dim index As Integer = 0
