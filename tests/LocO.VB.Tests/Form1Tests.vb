@@ -95,6 +95,17 @@ Public Class Form1Tests
 
         Form.MenuItem6.PerformClick()
         Finish()
+        ' Beenden ends the program's message loop: a loop run now returns at once (and takes
+        ' the quit message that would end the next message box's loop).
+        Dim watch As Stopwatch = Stopwatch.StartNew()
+        Using loopForm As New Form()
+            Dim guard As New Timer() With {.Interval = 5000}
+            AddHandler guard.Tick, Sub() loopForm.Close()
+            guard.Start()
+            Application.Run(loopForm)
+            guard.Stop()
+        End Using
+        Assert.True(watch.ElapsedMilliseconds < 5000)
 
         Start()
         Assert.Equal("0815", Form.edtUserid.Text)

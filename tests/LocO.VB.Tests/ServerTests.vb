@@ -17,7 +17,15 @@ Public Class ServerFixture
         host.IsBackground = True
         host.Start()
         Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & Port)
-        Thread.Sleep(500)
+        ' Waits until the server answers.
+        For attempt As Integer = 1 To 50
+            Try
+                [Get]("getlst.php")
+                Exit For
+            Catch ex As WebException
+                Thread.Sleep(100)
+            End Try
+        Next
     End Sub
 
     Public Function [Get](ByVal page As String) As String
