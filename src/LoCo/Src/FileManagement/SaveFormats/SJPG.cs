@@ -551,29 +551,8 @@ namespace LoCo.Src.FileManagement.SaveFormats
         private void Bw_Quantization(object sender, DoWorkEventArgs e)
         {
             ParallelData orig = e.Argument as ParallelData;
-            List<int> qtable = new List<int>();
-            int[,] QTable;
-            switch (orig.type)
-            {
-                case HelpFunctions.YCbCr_type.Cb:
-                case HelpFunctions.YCbCr_type.Cr:
-                    QTable = QuantizationTables.GetQTable(options.qtype, false);
-                    break;
-                case HelpFunctions.YCbCr_type.Y:
-                default:
-                    QTable = QuantizationTables.GetQTable(options.qtype, true);
-                    break;
-            }
-            for (int v = 0; v < 8; v++)
-            {
-                for (int u = 0; u < 8; u++)
-                {
-                    int posVU = u + v * 8;
-                    // Math.Round rounds halves to even by default, for example 2.5 becomes 2 and
-                    // 3.5 becomes 4.
-                    qtable.Add((int)Math.Round(((double)orig.double_data[posVU] / (double)QTable[v, u])));
-                }
-            }
+            bool chroma = orig.type == HelpFunctions.YCbCr_type.Cb || orig.type == HelpFunctions.YCbCr_type.Cr;
+            List<int> qtable = QuantizationTables.GetQ_data(orig.double_data, options.qtype, !chroma);
             switch (orig.type)
             {
                 case HelpFunctions.YCbCr_type.Cb:

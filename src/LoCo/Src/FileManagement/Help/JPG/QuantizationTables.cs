@@ -103,8 +103,8 @@ namespace LoCo.Src.FileManagement.Help.JPG
         }
 
         /// <summary>
-        /// Quantises one block of 64 DCT coefficients the same way SJPG.Bw_Quantization does, so
-        /// the sequential and the parallel path write the same file.
+        /// Quantises one block of 64 DCT coefficients; SJPG's sequential and parallel paths both
+        /// use it, so they write the same file.
         /// </summary>
         public static List<int> GetQ_data(List<double> dct, Q_type type, bool luminance)
         {
@@ -114,6 +114,8 @@ namespace LoCo.Src.FileManagement.Help.JPG
             {
                 for (int u = 0; u < 8; u++)
                 {
+                    // Math.Round rounds halves to even by default, for example 2.5 becomes 2 and
+                    // 3.5 becomes 4.
                     result.Add((int)Math.Round(dct[u + v * 8] / (double)QTable[v, u]));
                 }
             }
