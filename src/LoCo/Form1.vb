@@ -236,10 +236,7 @@ Public Class Form1
         'als URL mit einem HttpWebRequest an den Server.
         Try
             Dim sourceReq As HttpWebRequest = DirectCast(HttpWebRequest.Create("http://loco.ralvimex.de/updpos.php?userid=" & userid & "&lon=" & longitude & "&lat=" & latitude & "&date=" & datetime & "&gps=" & gpsmodule), HttpWebRequest)
-            Dim sourceRes As HttpWebResponse = DirectCast(sourceReq.GetResponse, HttpWebResponse)
-            Dim reader As StreamReader = New StreamReader(sourceRes.GetResponseStream)
-            reader.ReadToEnd()
-            sourceRes.Close()
+            sourceReq.GetResponse().Close()
         Catch ex As Exception
 
         End Try
