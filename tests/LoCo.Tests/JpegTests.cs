@@ -99,6 +99,21 @@ namespace LoCo.Tests
             }
         }
 
+        // libjpeg, behind ODefault, rejects a Huffman table that holds the all-ones code.
+        [Fact]
+        public void SaveOptimal_ReadsThroughODefaultAsThroughOJPG()
+        {
+            ImageInformation image = Png("optimal", Gradient);
+
+            foreach (SaveOptions_JPEG option in new MainForm().saveFileOptions.Cast<SaveOptions_JPEG>().Where(o => o.optimal && o.qtype == QuantizationTables.Q_type.Q75))
+            {
+                ImageInformation read = SaveAndOpen(image, option);
+                ImageInformation other = new ODefault().OpenFile(Path.GetFullPath(option.GetPath()));
+                Assert.True(MeanError(read.data, other.data) < 2, option + ": " + MeanError(read.data, other.data));
+                other.data.Dispose();
+            }
+        }
+
         // Every block carries one AC coefficient after a long run of zeros: in luminance after 19
         // zeros (a ZRL, then run 3), in Cb after 15 zeros (run 15, category 2 in the chroma table).
         [Fact]

@@ -1336,6 +1336,10 @@ namespace LoCo.Src.FileManagement.Help.JPG
                 maxPercentage /= 2;
             }
 
+            // The placeholder "FF" is the rarest leaf, so it takes the all-ones code that
+            // InitializeDHT keeps out of the written table.
+            huffmanTable.Add(new HuffTable(maxPercentage, "FF"));
+
             // Sorting in descending order puts the two least frequent nodes at the end, where the
             // merge loop takes them.
             huffmanTable.Sort((HuffTable x, HuffTable y) => y.percentage.CompareTo(x.percentage));
