@@ -85,7 +85,11 @@ Public Class Form1
 
             Label3.Text = "Länge:"
             Label4.Text = "Breite:"
-            Button2.Text = "GPS Starten"
+            If GPS.Opened Then
+                Button2.Text = "GPS Beenden"
+            Else
+                Button2.Text = "GPS Starten"
+            End If
 
             If Button1.Text = "Position is not beeing sent." Then
                 Button1.Text = "Position wird nicht gesendet."
@@ -127,7 +131,11 @@ Public Class Form1
 
             Label3.Text = "Long.:"
             Label4.Text = "Lat.:"
-            Button2.Text = "Start GPS"
+            If GPS.Opened Then
+                Button2.Text = "Stop GPS"
+            Else
+                Button2.Text = "Start GPS"
+            End If
 
             If Button1.Text = "Position wird nicht gesendet." Then
                 Button1.Text = "Position is not beeing sent."
@@ -448,6 +456,7 @@ Public Class Form1
 
             Dim reader As StreamReader = New StreamReader(sourceRes.GetResponseStream)
             receivedata = Split(reader.ReadLine, ",")
+            sourceRes.Close()
 
             lblLastLon.Text = receivedata(1)
             lblLastLat.Text = receivedata(2)
@@ -456,7 +465,7 @@ Public Class Form1
 
 
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical, IIf(lang = "de", "Fehler", "Error"))
         End Try
     End Sub
 
@@ -508,7 +517,7 @@ Public Class Form1
     Private Sub Button3_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
 
         Try
-            Dim strSourceURL As String = "http://loco.ralvimex.de/bindnick.php?userid=" & userid & "&nickname=" & edtNickname.Text
+            Dim strSourceURL As String = "http://loco.ralvimex.de/bindnick.php?userid=" & userid & "&nickname=" & Uri.EscapeDataString(edtNickname.Text)
 
             Dim sourceReq As HttpWebRequest = DirectCast(HttpWebRequest.Create(strSourceURL), HttpWebRequest)
 
@@ -517,6 +526,7 @@ Public Class Form1
 
             Dim reader As StreamReader = New StreamReader(sourceRes.GetResponseStream)
             bindnick = reader.ReadLine
+            sourceRes.Close()
 
             If lang = "de" Then
 
@@ -538,7 +548,7 @@ Public Class Form1
             End If
 
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical, IIf(lang = "de", "Fehler", "Error"))
         End Try
     End Sub
 

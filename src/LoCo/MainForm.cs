@@ -104,6 +104,7 @@ namespace LoCo
                 string filepath = openFileDialog_single.FileName;
                 statusInfo.Text = "Opening image: " + filepath;
                 Log.Add("Load Image - Image filepath: " + filepath, Log.MSG_TYPE.message);
+                ImageInformation previous = imageInformation;
 
                 try
                 {
@@ -176,7 +177,8 @@ namespace LoCo
                 catch (Exception ex)
                 {
                     // Any exception from either loader, including a null result from ODefault,
-                    // ends here and leaves the controls in their previous state.
+                    // ends here and leaves the image and the controls in their previous state.
+                    imageInformation = previous;
                     Log.Add("Load Image - Unable to load image: " + ex.ToString(), Log.MSG_TYPE.error);
                     statusInfo.Text = "Loading failed...";
                 }

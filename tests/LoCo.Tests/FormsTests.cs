@@ -52,6 +52,43 @@ namespace LoCo.Tests
             form.Dispose();
         }
 
+        // Clicks File > Open and answers the dialog with the path, as a user types it.
+        static void Open(MainForm form, string path)
+        {
+            OpenFileDialog dialog = Field<OpenFileDialog>(form, "openFileDialog_single");
+            System.Windows.Forms.Timer answer = new System.Windows.Forms.Timer { Interval = 300 };
+            answer.Tick += (s, e) =>
+            {
+                answer.Stop();
+                BindingFlags flags = BindingFlags.NonPublic | BindingFlags.Instance;
+                ((ComboBox)typeof(FileDialog).GetField("fileNameComboBox", flags).GetValue(dialog)).Text = path;
+                ((Button)typeof(FileDialog).GetField("openSaveButton", flags).GetValue(dialog)).PerformClick();
+            };
+            answer.Start();
+            Field<ToolStripMenuItem>(form, "openToolStripMenuItem").PerformClick();
+        }
+
+        [Fact]
+        public void Open_ShowsTheImageAndAFailedOpenKeepsIt()
+        {
+            MainForm form = new MainForm();
+            form.Show();
+            JpegTests.Png("shown", JpegTests.Gradient);
+            File.WriteAllText("broken.jpg", "no image");
+
+            Open(form, Path.GetFullPath("shown.png"));
+            Assert.Equal("Image loaded successfully via Default method", Field<ToolStripStatusLabel>(form, "statusInfo").Text);
+            Assert.StartsWith("Resolution: 37 x 21 px (24 bit) | size: ", Field<ToolStripStatusLabel>(form, "statusbar_imageInfo").Text);
+            Assert.True(Field<ToolStripMenuItem>(form, "saveToolStripMenuItem").Enabled);
+            ImageInformation shown = Field<ImageInformation>(form, "imageInformation");
+
+            // Neither OJPG nor ODefault reads it: the image shown stays the one to save and test.
+            Open(form, Path.GetFullPath("broken.jpg"));
+            Assert.Equal("Loading failed...", Field<ToolStripStatusLabel>(form, "statusInfo").Text);
+            Assert.Same(shown, Field<ImageInformation>(form, "imageInformation"));
+            form.Close();
+        }
+
         [Fact]
         public void StatusBarSize_InTheLargestPowerOf1024()
         {

@@ -1,6 +1,7 @@
 using LoCo;
 using LoCo.Src.Debug;
 using LoCo.Src.FileManagement;
+using LoCo.Src.FileManagement.Help;
 using LoCo.Src.FileManagement.Help.JPG;
 using LoCo.Src.FileManagement.OpenFormats;
 using LoCo.Src.FileManagement.SaveFormats;
@@ -114,6 +115,84 @@ namespace LoCo.Tests
             }
         }
 
+        // Layouts that other writers use, made from a file of SJPG's; OJPG must read each as
+        // libjpeg (behind ODefault) does.
+        [Fact]
+        public void OpenJpeg_ReadsTheLayoutsOfOtherWriters()
+        {
+            ImageInformation image = Png("layouts", Gradient);
+            SaveOptions_JPEG option = new SaveOptions_JPEG(SJPG.chromaSubsampling.subsample_444, QuantizationTables.Q_type.Q75);
+            new SJPG(image, "layouts.jpg", option).SaveFile();
+            byte[] jpeg = File.ReadAllBytes("layouts.jpg");
+            ImageInformation thumbnail = Png("thumbnail", (x, y) => Color.Blue, 8, 8);
+            new SJPG(thumbnail, "thumbnail.jpg", new SaveOptions_JPEG(SJPG.chromaSubsampling.subsample_420, QuantizationTables.Q_type.Q05)).SaveFile();
+            byte[] thumb = File.ReadAllBytes("thumbnail.jpg");
+            int app0End = 4 + (jpeg[4] << 8 | jpeg[5]);
+            byte[] app1 = new byte[] { 0xFF, 0xE1, (byte)((thumb.Length + 2) >> 8), (byte)(thumb.Length + 2) };
+
+            // Both quantization tables in one DQT segment, all Huffman tables in one DHT segment,
+            // and a metadata segment that holds a thumbnail.
+            AssertReadsAsLibjpeg("dqt", Merge(jpeg, 0xDB), 37);
+            AssertReadsAsLibjpeg("dht", Merge(jpeg, 0xC4), 37);
+            AssertReadsAsLibjpeg("app1", jpeg.Take(app0End).Concat(app1).Concat(thumb).Concat(jpeg.Skip(app0End)).ToArray(), 37);
+
+            // Padding blocks whose DC differs from the block before: a 4:2:2 file of two block
+            // columns, dark and bright, told that it is one block wide.
+            ImageInformation halves = Png("halves", (x, y) => x < 8 ? Color.FromArgb(60, 60, 60) : Color.FromArgb(200, 200, 200), 16, 16);
+            new SJPG(halves, "halves.jpg", new SaveOptions_JPEG(SJPG.chromaSubsampling.subsample_422, QuantizationTables.Q_type.Q95)).SaveFile();
+            byte[] padded = File.ReadAllBytes("halves.jpg");
+            int sof = Enumerable.Range(0, padded.Length).First(i => padded[i] == 0xFF && padded[i + 1] == 0xC0);
+            padded[sof + 8] = 8;
+            AssertReadsAsLibjpeg("padding", padded, 8);
+        }
+
+        static void AssertReadsAsLibjpeg(string name, byte[] jpeg, int width)
+        {
+            string path = Path.GetFullPath(name + ".jpg");
+            File.WriteAllBytes(path, jpeg);
+            ImageInformation read = new OJPG(null).OpenFile(path);
+            ImageInformation other = new ODefault().OpenFile(path);
+            Assert.True(read != null, name);
+            Assert.Equal(width, read.general.width);
+            Assert.True(MeanError(read.data, other.data) < 2, name + ": " + MeanError(read.data, other.data));
+            other.data.Dispose();
+        }
+
+        // Moves the tables of every segment with the marker into one segment, where the first was.
+        static byte[] Merge(byte[] jpeg, byte marker)
+        {
+            List<byte> head = jpeg.Take(2).ToList(), tables = new List<byte>();
+            int pos = 2, at = -1;
+            while (jpeg[pos + 1] != 0xDA)
+            {
+                int length = jpeg[pos + 2] << 8 | jpeg[pos + 3];
+                if (jpeg[pos + 1] != marker)
+                    head.AddRange(jpeg.Skip(pos).Take(length + 2));
+                else
+                {
+                    at = at < 0 ? head.Count : at;
+                    tables.AddRange(jpeg.Skip(pos + 4).Take(length - 2));
+                }
+                pos += length + 2;
+            }
+            head.InsertRange(at, new byte[] { 0xFF, marker, (byte)((tables.Count + 2) >> 8), (byte)(tables.Count + 2) }.Concat(tables));
+            return head.Concat(jpeg.Skip(pos)).ToArray();
+        }
+
+        [Fact]
+        public void ScanBits_PadWithOnesAndHeaderValuesReadBigEndian()
+        {
+            MemoryStream stream = new MemoryStream();
+            BinaryWriter writer = new BinaryWriter(stream);
+            long size = 0;
+            BinList rest = new BinList("10110011101").WriteToFile(writer, ref size);
+            rest.WriteToFile(writer, ref size, true);
+
+            Assert.Equal(new byte[] { 0xB3, 0xBF }, stream.ToArray());
+            Assert.Equal(2, size);
+            Assert.Equal(0x1234, new ByteArray(2, 0x1234).GetValue_uint());
+        }
+
         // Every block carries one AC coefficient after a long run of zeros: in luminance after 19
         // zeros (a ZRL, then run 3), in Cb after 15 zeros (run 15, category 2 in the chroma table).
         [Fact]
@@ -197,6 +276,11 @@ namespace LoCo.Tests
             Log.Enable(true);
             Log.Add("after");
             Assert.EndsWith("after", File.ReadAllLines(logPath).Last());
+
+            // A matrix shorter than its size goes to Error.txt and leaves the log file writable.
+            Log.AddMatrix2D("short", new List<byte> { 1, 2, 3 }, 2, 2);
+            Log.Add("after the matrix");
+            Assert.EndsWith("after the matrix", File.ReadAllLines(logPath).Last());
         }
     }
 }

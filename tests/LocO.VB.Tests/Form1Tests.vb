@@ -48,6 +48,19 @@ Public Class Form1Tests
         Assert.Equal("GPS getrennt", Form.lblGPSStatus.Text)
         Assert.Equal(0, Form.barSat.Value)
         Assert.False(Form.Button1.Enabled)
+
+        ' A language switch while the GPS runs and sends: the next click still stops both.
+        Form.Button2.PerformClick()
+        PumpUntil(Function() Form.Button1.Enabled)
+        Form.Button1.PerformClick()
+        Form.MenuItem8.PerformClick()
+        Assert.Equal("Stop GPS", Form.Button2.Text)
+        Assert.Equal("Position is beeing sent...", Form.Button1.Text)
+
+        Form.Button2.PerformClick()
+        Assert.Equal("Start GPS", Form.Button2.Text)
+        Assert.Equal("GPS offline", Form.lblGPSStatus.Text)
+        Assert.False(Form.UpdTimer.Enabled)
     End Sub
 
     <Fact>

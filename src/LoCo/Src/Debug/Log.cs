@@ -122,19 +122,21 @@ namespace LoCo.Src.Debug
                 if (!Directory.Exists("Logs"))
                     Directory.CreateDirectory("Logs");
 
-                StreamWriter file = new StreamWriter(fileName, true);
-
-                for(int j = 0; j < height; j++)
+                // using closes the file also when the list is too short.
+                using (StreamWriter file = new StreamWriter(fileName, true))
                 {
-                    string tmp = indentation;
-                    for (int i = 0; i < width; i++)
+                    for(int j = 0; j < height; j++)
                     {
-                        tmp += String.Format("{0,-3}", list[i + j * width].ToString())+"  ";
+                        string tmp = indentation;
+                        for (int i = 0; i < width; i++)
+                        {
+                            tmp += String.Format("{0,-3}", list[i + j * width].ToString())+"  ";
+                        }
+                        file.WriteLine(tmp);
                     }
-                    file.WriteLine(tmp);
-                }
 
-                file.Close();
+                    file.Close();
+                }
             }
             catch (Exception e)
             {

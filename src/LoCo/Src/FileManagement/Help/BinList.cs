@@ -70,6 +70,7 @@ namespace LoCo.Src.FileManagement.Help
                 for (; l < this.bits.Count; l++)
                 {
                     tmp.bits.Add(this.bits[l]);
+                    tmp.message += (this.bits[l] ? "1" : "0");
                 }
             }
 
@@ -77,7 +78,7 @@ namespace LoCo.Src.FileManagement.Help
             {
                 byte tmpbyte = 0;
 
-                for (int i = 7; i >= 0 && ind < this.bits.Count; i--)
+                for (int i = 7; i >= 0; i--)
                 {
                     byte tmp2 = 1;
                     tmp2 <<= i;

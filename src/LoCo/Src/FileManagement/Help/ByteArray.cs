@@ -60,8 +60,8 @@ namespace LoCo.Src.FileManagement.Help
 
             for (int i = 0; i < value.Length; i++)
             {
-                if (i > value.Length - 1)
-                    result += (int)Math.Pow(256, value.Length - i - 1) + value[i];
+                if (i < value.Length - 1)
+                    result += (int)Math.Pow(256, value.Length - i - 1) * value[i];
                 else
                     result += value[i];
             }

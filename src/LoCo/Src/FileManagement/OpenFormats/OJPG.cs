@@ -66,10 +66,6 @@ namespace LoCo.Src.FileManagement.OpenFormats
                 Debug.Log.Add("OJPG - OpenFile - Removing additional blocks (Y)", Debug.Log.MSG_TYPE.message);
                 CutToRightSize();
 
-                // Compute DC elements
-                Debug.Log.Add("OJPG - OpenFile - Computing DC elements", Debug.Log.MSG_TYPE.message);
-                ModifyDCElements();
-
                 // Reorder Y blocks
                 Debug.Log.Add("OJPG - OpenFile - Reordering Y blocks", Debug.Log.MSG_TYPE.message);
                 ReorderYBlocks();
@@ -122,7 +118,7 @@ namespace LoCo.Src.FileManagement.OpenFormats
         private void LoadBitStream(string path)
         {
             imageInformation.general.size = new FileInfo(path).Length;
-            imageInformation.general.name = path;
+            imageInformation.general.name = new FileInfo(path).Name;
 
             doneReading = false;
 
@@ -163,6 +159,18 @@ namespace LoCo.Src.FileManagement.OpenFormats
                             SOS();
                             GetData();
                             break;
+                        // Every other segment (APPn, COM, ...) is skipped whole by its length, so
+                        // marker bytes inside it, such as an embedded thumbnail's, are not parsed.
+                        // Fill bytes and the markers without a length (TEM, RSTn, SOI, EOI) have
+                        // nothing to skip.
+                        default:
+                            if (b != 0xff && b != 0x01 && (b < 0xd0 || b > 0xd9))
+                            {
+                                byte[] temp = file.ReadBytes(2);
+                                Array.Reverse(temp);
+                                file.ReadBytes(BitConverter.ToUInt16(temp, 0) - 2);
+                            }
+                            break;
                     }
                 }
             }
@@ -193,7 +201,7 @@ namespace LoCo.Src.FileManagement.OpenFormats
             }
 
             // Check if MCU are ending with 0xFFD9
-            if ((data_temp[data_temp.Count - 1] != 0xd9) && ((data_temp[data_temp.Count - 2] != 0xff)))
+            if ((data_temp[data_temp.Count - 1] != 0xd9) || ((data_temp[data_temp.Count - 2] != 0xff)))
             {
                 throw new WrongFormatException("Missing EndOfImage (0xFFD9) mark at the end of image");
             }
@@ -501,63 +509,69 @@ namespace LoCo.Src.FileManagement.OpenFormats
             temp = file.ReadBytes(loaded);
 
 
-            // Table class and ID
-            string binary_value = ConvertBytesToString(this.GetSubArray(temp, 0, 1));
-            bool isDC = (binary_value[0] == '0');
-            bool isLuminance = binary_value[1] == '0';
-
-            // Htable
-            List<List<byte>> HuffmanValue = new List<List<byte>>();
-            List<int> size = new List<int>();
-
-            // code lengths for each bit
-            byte[] Li = this.GetSubArray(temp, 1, 16);
-
-            for (int i = 0; i < 16; i++)
+            // A segment may hold several tables; after each one counter is at the start of the
+            // next.
+            int counter = 0;
+            while (counter < loaded)
             {
-                HuffmanValue.Add(new List<byte>());
-                size.Add(Li[i]);
-            }
+                // Table class and ID
+                string binary_value = ConvertBytesToString(this.GetSubArray(temp, counter, 1));
+                bool isDC = (binary_value[0] == '0');
+                bool isLuminance = binary_value[1] == '0';
 
-            // symbols and their code lengths
-            int counter = 17;
-            int huffVal = 0;
-            // Symbols are sorted into per-length lists: each count is used up before moving to the
-            // next length.
-            while (huffVal < 16)
-            {
-                if (size[huffVal] > 0)
+                // Htable
+                List<List<byte>> HuffmanValue = new List<List<byte>>();
+                List<int> size = new List<int>();
+
+                // code lengths for each bit
+                byte[] Li = this.GetSubArray(temp, counter + 1, 16);
+
+                for (int i = 0; i < 16; i++)
                 {
-                    HuffmanValue[huffVal].Add(temp[counter]);
-                    size[huffVal]--;
-                    counter++;
+                    HuffmanValue.Add(new List<byte>());
+                    size.Add(Li[i]);
+                }
+
+                // symbols and their code lengths
+                counter += 17;
+                int huffVal = 0;
+                // Symbols are sorted into per-length lists: each count is used up before moving to the
+                // next length.
+                while (huffVal < 16)
+                {
+                    if (size[huffVal] > 0)
+                    {
+                        HuffmanValue[huffVal].Add(temp[counter]);
+                        size[huffVal]--;
+                        counter++;
+                    }
+                    else
+                    {
+                        huffVal++;
+                    }
+                }
+                // Each of the four class/ID combinations sets its own checklist flag; a repeated table
+                // replaces the earlier one.
+                if (isDC && isLuminance)
+                {
+                    DHT.AssignTables(HuffmanValue, DHT.dhtType.DC_luminance);
+                    checklist |= DoneChecklist.dht0;
+                }
+                else if (!isDC && isLuminance)
+                {
+                    DHT.AssignTables(HuffmanValue, DHT.dhtType.AC_luminance);
+                    checklist |= DoneChecklist.dht1;
+                }
+                else if (isDC && !isLuminance)
+                {
+                    DHT.AssignTables(HuffmanValue, DHT.dhtType.DC_chrominance);
+                    checklist |= DoneChecklist.dht2;
                 }
                 else
                 {
-                    huffVal++;
+                    DHT.AssignTables(HuffmanValue, DHT.dhtType.AC_chrominance);
+                    checklist |= DoneChecklist.dht3;
                 }
-            }
-            // Each of the four class/ID combinations sets its own checklist flag; a repeated table
-            // replaces the earlier one.
-            if (isDC && isLuminance)
-            {
-                DHT.AssignTables(HuffmanValue, DHT.dhtType.DC_luminance);
-                checklist |= DoneChecklist.dht0;
-            }
-            else if (!isDC && isLuminance)
-            {
-                DHT.AssignTables(HuffmanValue, DHT.dhtType.AC_luminance);
-                checklist |= DoneChecklist.dht1;
-            }
-            else if (isDC && !isLuminance)
-            {
-                DHT.AssignTables(HuffmanValue, DHT.dhtType.DC_chrominance);
-                checklist |= DoneChecklist.dht2;
-            }
-            else
-            {
-                DHT.AssignTables(HuffmanValue, DHT.dhtType.AC_chrominance);
-                checklist |= DoneChecklist.dht3;
             }
         }
 
@@ -614,43 +628,49 @@ namespace LoCo.Src.FileManagement.OpenFormats
 
             temp = file.ReadBytes(loaded);
 
-            // info
-            string binary_value = ConvertBytesToString(this.GetSubArray(temp, 0, 1));
-            int element_precission = (binary_value[0] == '0') ? 1 : 2;
-            int table_ID = (binary_value[1] == '0') ? 0 : 1;
-
-            // table
-            List<int> table = new List<int>();
-            // Every byte after the info byte is taken as one table, so one segment is expected to
-            // hold exactly one table.
-            for (int i = 1; i < loaded; i++)
+            // A segment may hold several tables, one after the other.
+            int start = 0;
+            while (start < loaded)
             {
-                if (element_precission == 1)
+                // info
+                string binary_value = ConvertBytesToString(this.GetSubArray(temp, start, 1));
+                int element_precission = (binary_value[0] == '0') ? 1 : 2;
+                int table_ID = (binary_value[1] == '0') ? 0 : 1;
+
+                // table
+                List<int> table = new List<int>();
+                // The info byte is followed by the table's 64 entries, of one or two bytes each.
+                int end = start + 1 + 64 * element_precission;
+                for (int i = start + 1; i < end; i++)
                 {
-                    table.Add(temp[i]);
+                    if (element_precission == 1)
+                    {
+                        table.Add(temp[i]);
+                    }
+                    else
+                    {
+                        byte[] help = this.GetSubArray(temp, i, 2);
+                        Array.Reverse(help);
+                        table.Add(BitConverter.ToUInt16(help, 0));
+                        i++;
+                    }
+                }
+                start = end;
+
+                // Tables are stored in zig-zag order and are put into row order here, the same order
+                // as the decoded blocks.
+                table = HelpFunctions.Get8x8From_ZigZag(table);
+
+                QuantizationTables.LoadReadTable(table, table_ID == 0);
+
+                if (table_ID == 0)
+                {
+                    checklist |= DoneChecklist.dqt0;
                 }
                 else
                 {
-                    byte[] help = this.GetSubArray(temp, i, 2);
-                    Array.Reverse(help);
-                    table.Add(BitConverter.ToUInt16(help, 0));
-                    i++;
+                    checklist |= DoneChecklist.dqt1;
                 }
-            }
-
-            // Tables are stored in zig-zag order and are put into row order here, the same order
-            // as the decoded blocks.
-            table = HelpFunctions.Get8x8From_ZigZag(table);
-
-            QuantizationTables.LoadReadTable(table, table_ID == 0);
-
-            if (table_ID == 0)
-            {
-                checklist |= DoneChecklist.dqt0;
-            }
-            else
-            {
-                checklist |= DoneChecklist.dqt1;
             }
         }
 
@@ -725,8 +745,8 @@ namespace LoCo.Src.FileManagement.OpenFormats
             // 8, 11.
             for (int i = 1; i < blocks_y.Count; i++) // Start from 2nd one
             {
-                // Y blocks set to null as padding are skipped, and the sum continues from the last
-                // real block.
+                // CutToRightSize runs this before it marks the padding, so every Y block, padding
+                // included, still has its data and its difference counts.
                 if (blocks_y[i].data != null)
                 {
                     blocks_y[i].data[0] = blocks_y[last_non_null].data[0] + blocks_y[i].data[0];
@@ -772,6 +792,9 @@ namespace LoCo.Src.FileManagement.OpenFormats
                 }
             }
 
+            // Compute DC elements, while the padding blocks still hold their DC differences
+            Debug.Log.Add("OJPG - OpenFile - Computing DC elements", Debug.Log.MSG_TYPE.message);
+            ModifyDCElements();
 
             int width = imageInformation.general.width;
             int height = imageInformation.general.height;
