@@ -38,11 +38,11 @@ namespace LoCo
             this.saveToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
             this.toolStripSeparator1 = new System.Windows.Forms.ToolStripSeparator();
             this.exitToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
-            this.informationsToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+            this.testingToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
             this.runTestsToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
             this.toolStripSeparator3 = new System.Windows.Forms.ToolStripSeparator();
             this.openLastTestResultsToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
-            this.helpToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+            this.debugToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
             this.openLogDirectoryToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
             this.toolStripSeparator2 = new System.Windows.Forms.ToolStripSeparator();
             this.logsEnabledToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
@@ -63,8 +63,8 @@ namespace LoCo
             // 
             this.menuStrip_main.Items.AddRange(new System.Windows.Forms.ToolStripItem[] {
             this.fileToolStripMenuItem,
-            this.informationsToolStripMenuItem,
-            this.helpToolStripMenuItem});
+            this.testingToolStripMenuItem,
+            this.debugToolStripMenuItem});
             this.menuStrip_main.Location = new System.Drawing.Point(0, 0);
             this.menuStrip_main.Name = "menuStrip_main";
             this.menuStrip_main.Size = new System.Drawing.Size(801, 24);
@@ -108,15 +108,15 @@ namespace LoCo
             this.exitToolStripMenuItem.Text = "Exit";
             this.exitToolStripMenuItem.Click += new System.EventHandler(this.OnFileExitClick);
             // 
-            // informationsToolStripMenuItem
+            // testingToolStripMenuItem
             // 
-            this.informationsToolStripMenuItem.DropDownItems.AddRange(new System.Windows.Forms.ToolStripItem[] {
+            this.testingToolStripMenuItem.DropDownItems.AddRange(new System.Windows.Forms.ToolStripItem[] {
             this.runTestsToolStripMenuItem,
             this.toolStripSeparator3,
             this.openLastTestResultsToolStripMenuItem});
-            this.informationsToolStripMenuItem.Name = "informationsToolStripMenuItem";
-            this.informationsToolStripMenuItem.Size = new System.Drawing.Size(58, 20);
-            this.informationsToolStripMenuItem.Text = "Testing";
+            this.testingToolStripMenuItem.Name = "testingToolStripMenuItem";
+            this.testingToolStripMenuItem.Size = new System.Drawing.Size(58, 20);
+            this.testingToolStripMenuItem.Text = "Testing";
             // 
             // runTestsToolStripMenuItem
             // 
@@ -138,15 +138,15 @@ namespace LoCo
             this.openLastTestResultsToolStripMenuItem.Text = "Open last test results";
             this.openLastTestResultsToolStripMenuItem.Click += new System.EventHandler(this.openLastTestResultsToolStripMenuItem_Click);
             // 
-            // helpToolStripMenuItem
+            // debugToolStripMenuItem
             // 
-            this.helpToolStripMenuItem.DropDownItems.AddRange(new System.Windows.Forms.ToolStripItem[] {
+            this.debugToolStripMenuItem.DropDownItems.AddRange(new System.Windows.Forms.ToolStripItem[] {
             this.openLogDirectoryToolStripMenuItem,
             this.toolStripSeparator2,
             this.logsEnabledToolStripMenuItem});
-            this.helpToolStripMenuItem.Name = "helpToolStripMenuItem";
-            this.helpToolStripMenuItem.Size = new System.Drawing.Size(54, 20);
-            this.helpToolStripMenuItem.Text = "Debug";
+            this.debugToolStripMenuItem.Name = "debugToolStripMenuItem";
+            this.debugToolStripMenuItem.Size = new System.Drawing.Size(54, 20);
+            this.debugToolStripMenuItem.Text = "Debug";
             // 
             // openLogDirectoryToolStripMenuItem
             // 
@@ -245,14 +245,14 @@ namespace LoCo
         private ToolStripMenuItem saveToolStripMenuItem;
         private ToolStripSeparator toolStripSeparator1;
         private ToolStripMenuItem exitToolStripMenuItem;
-        private ToolStripMenuItem helpToolStripMenuItem;
+        private ToolStripMenuItem debugToolStripMenuItem;
         private StatusStrip statusStrip_main;
         private ToolStripStatusLabel statusInfo;
         private OpenFileDialog openFileDialog_single;
         private SaveFileDialog saveFileDialog_single;
         private PictureBox pictureBox;
         private ToolStripMenuItem openLogDirectoryToolStripMenuItem;
-        private ToolStripMenuItem informationsToolStripMenuItem;
+        private ToolStripMenuItem testingToolStripMenuItem;
         private ToolStripSeparator toolStripSeparator2;
         private ToolStripMenuItem logsEnabledToolStripMenuItem;
         private ToolStripMenuItem runTestsToolStripMenuItem;
