@@ -1109,11 +1109,11 @@ namespace LoCo.Src.FileManagement.SaveFormats
                     break;
                 case chromaSubsampling.subsample_422:
                     {
-                        bool widthEvenNumber;
+                        bool hasAdjustedWidth;
                         if (width_MCUs % 2 != 0)
                         {
                             width_MCUs++;
-                            widthEvenNumber = true;
+                            hasAdjustedWidth = true;
                         }
                         else
                             break;
@@ -1124,10 +1124,10 @@ namespace LoCo.Src.FileManagement.SaveFormats
                         {
                             for (int x = 0; x < width_MCUs; x++)
                             {
-                                int pos = x + y * (widthEvenNumber ? width_MCUs - 1 : width_MCUs);
+                                int pos = x + y * (hasAdjustedWidth ? width_MCUs - 1 : width_MCUs);
                                 if (x == width_MCUs - 1)
                                 {
-                                    if (widthEvenNumber)
+                                    if (hasAdjustedWidth)
                                     {
                                         if (y != height_MCUs - 1)
                                             q_data_y.Insert(pos, new List<int>(new int[64]));
@@ -1145,27 +1145,27 @@ namespace LoCo.Src.FileManagement.SaveFormats
                         break;
                     else
                     {
-                        bool widthEvenNumber=false, heightEvenNumber=false;
+                        bool hasAdjustedWidth=false, hasAdjustedHeight=false;
                         if (width_MCUs % 2 != 0)
                         {
                             width_MCUs++;
-                            widthEvenNumber = true;
+                            hasAdjustedWidth = true;
                         }
                         if (height_MCUs% 2 != 0)
                         {
                             height_MCUs++;
-                            heightEvenNumber = true;
+                            hasAdjustedHeight = true;
                         }
                         for (int y = height_MCUs - 1; y >= 0; y--)
                         {
                             for (int x = 0; x < width_MCUs; x++)
                             {
-                                int pos = x + y * (widthEvenNumber ? width_MCUs - 1 : width_MCUs);
+                                int pos = x + y * (hasAdjustedWidth ? width_MCUs - 1 : width_MCUs);
                                 if (x == width_MCUs - 1 || y==height_MCUs-1)
                                 {
                                     if (y != height_MCUs - 1)
                                     {
-                                        if (widthEvenNumber)
+                                        if (hasAdjustedWidth)
                                             q_data_y.Insert(pos, new List<int>(new int[64]));
                                     }
                                     else
@@ -1173,7 +1173,7 @@ namespace LoCo.Src.FileManagement.SaveFormats
                                         // The new bottom row, or the right-hand block of the last
                                         // row, is appended one block at a time for each x in that
                                         // row.
-                                        if(heightEvenNumber || widthEvenNumber)
+                                        if(hasAdjustedHeight || hasAdjustedWidth)
                                             q_data_y.Add(new List<int>(new int[64]));
                                     }
                                 }
