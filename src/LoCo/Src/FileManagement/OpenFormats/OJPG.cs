@@ -215,8 +215,8 @@ namespace LoCo.Src.FileManagement.OpenFormats
 
             int samples;
             int block_count;
-            int cut_to_range = (int)Math.Ceiling(imageInformation.general.width / 8.0);
-            int height_to_range = (int)Math.Ceiling(imageInformation.general.height / 8.0);
+            int width_ranged = (int)Math.Ceiling(imageInformation.general.width / 8.0);
+            int height_ranged = (int)Math.Ceiling(imageInformation.general.height / 8.0);
             int width_addit = 0;
             int height_addit = 0;
             // The expected block count comes from the padded MCU grid. Example for 4:2:0 with 3x3
@@ -226,21 +226,21 @@ namespace LoCo.Src.FileManagement.OpenFormats
             {
                 case SJPG.chromaSubsampling.subsample_444:
                     samples = 1;
-                    block_count = cut_to_range * height_to_range * 3;
+                    block_count = width_ranged * height_ranged * 3;
                     break;
                 case SJPG.chromaSubsampling.subsample_422:
                     samples = 2;
-                    if (cut_to_range % 2 != 0) width_addit = 1;
-                    int temp = (cut_to_range + width_addit) * height_to_range;
+                    if (width_ranged % 2 != 0) width_addit = 1;
+                    int temp = (width_ranged + width_addit) * height_ranged;
                     // In 4:2:2 each pair of Y blocks shares one Cb and one Cr block, so chroma
                     // adds as many blocks as there are Y blocks.
                     block_count = temp + 2 * temp / 2;
                     break;
                 case SJPG.chromaSubsampling.subsample_420:
                     samples = 4;
-                    if (cut_to_range % 2 != 0) width_addit = 1;
-                    if (height_to_range % 2 != 0) height_addit = 1;
-                    temp = (cut_to_range + width_addit) * (height_to_range + height_addit);
+                    if (width_ranged % 2 != 0) width_addit = 1;
+                    if (height_ranged % 2 != 0) height_addit = 1;
+                    temp = (width_ranged + width_addit) * (height_ranged + height_addit);
                     block_count = temp + 2 * temp / 4;
                     break;
                 default:
@@ -254,16 +254,16 @@ namespace LoCo.Src.FileManagement.OpenFormats
 
             bool first_of_MCU = true;
 
-            string help = String.Empty;
+            string bit_buffer = String.Empty;
 
-            string temp_help = String.Empty;
+            string code_bits = String.Empty;
             blocks = new List<Block>();
             List<int> output_matix = new List<int>(new int[64]); // needs pre-initialization
             int block_num = 0;
 
             // Bytes are turned into a string of '0' and '1' characters a few at a time, so the
             // whole scan is never held as one huge string.
-            AddBinary(data_temp, ref help);
+            AddBinary(data_temp, ref bit_buffer);
             while (!stop)
             {
                 // if block completed
@@ -327,44 +327,44 @@ namespace LoCo.Src.FileManagement.OpenFormats
 
                 RLC_AC tempACDC = null;
                 // prepare next bits in the stream
-                if (help.Length == 0) AddBinary(data_temp, ref help);
-                if (help.Length == 0) throw new IndexOutOfRangeException("Wrong MCU - out of characters");
+                if (bit_buffer.Length == 0) AddBinary(data_temp, ref bit_buffer);
+                if (bit_buffer.Length == 0) throw new IndexOutOfRangeException("Wrong MCU - out of characters");
 
                 // Bits are moved one at a time into the candidate code until it matches a Huffman
                 // code; JPEG codes are at most 16 bits long, so a longer candidate means the
                 // stream cannot be decoded.
-                temp_help += help[0];
-                help = help.Remove(0, 1);
-                if (temp_help.Length > 16) throw new WrongFormatException("Unable to decode the file");
+                code_bits += bit_buffer[0];
+                bit_buffer = bit_buffer.Remove(0, 1);
+                if (code_bits.Length > 16) throw new WrongFormatException("Unable to decode the file");
 
                 // fing proper DC table
                 if (first_of_MCU)
                 {
                     if (isLuminance)
                     {
-                        tempACDC = DHT.TryTable(new BinList(temp_help), DHT.dhtType.DC_luminance);
+                        tempACDC = DHT.TryTable(new BinList(code_bits), DHT.dhtType.DC_luminance);
                     }
                     else
                     {
-                        tempACDC = DHT.TryTable(new BinList(temp_help), DHT.dhtType.DC_chrominance);
+                        tempACDC = DHT.TryTable(new BinList(code_bits), DHT.dhtType.DC_chrominance);
                     }
                 }
                 else // find proper AC table
                 {
                     if (isLuminance)
                     {
-                        tempACDC = DHT.TryTable(new BinList(temp_help), DHT.dhtType.AC_luminance);
+                        tempACDC = DHT.TryTable(new BinList(code_bits), DHT.dhtType.AC_luminance);
                     }
                     else
                     {
-                        tempACDC = DHT.TryTable(new BinList(temp_help), DHT.dhtType.AC_chrominance);
+                        tempACDC = DHT.TryTable(new BinList(code_bits), DHT.dhtType.AC_chrominance);
                     }
                 }
 
                 // decode pixel data
                 if (tempACDC != null)
                 {
-                    temp_help = String.Empty;
+                    code_bits = String.Empty;
 
                     // The "00" symbol means end-of-block only for AC codes; as the first code of a
                     // block it is a DC difference of category 0, so the block simply continues
@@ -399,17 +399,17 @@ namespace LoCo.Src.FileManagement.OpenFormats
                             // The value bits may straddle the buffered bits, so at least one more
                             // chunk is appended before taking the substring; a size larger than
                             // the refilled buffer would still fail in Substring.
-                            if (tempACDC.size >= help.Length)
+                            if (tempACDC.size >= bit_buffer.Length)
                             {
-                                AddBinary(data_temp, ref help);
-                                if (help.Length == 0) throw new IndexOutOfRangeException("Wrong MCU - out of characters");
+                                AddBinary(data_temp, ref bit_buffer);
+                                if (bit_buffer.Length == 0) throw new IndexOutOfRangeException("Wrong MCU - out of characters");
                             }
 
                             // Categories.GetValue turns the raw size-bit field into a signed
                             // coefficient, e.g. size 3 with bits "101" is 5.
-                            int value = Categories.GetValue(new BinList(help.Substring(0, tempACDC.size)));
+                            int value = Categories.GetValue(new BinList(bit_buffer.Substring(0, tempACDC.size)));
 
-                            help = help.Remove(0, tempACDC.size);
+                            bit_buffer = bit_buffer.Remove(0, tempACDC.size);
 
 
                             // The run of zeros comes before the coefficient, so the zeros are
@@ -425,7 +425,7 @@ namespace LoCo.Src.FileManagement.OpenFormats
                             output_matix[block_position] = value;
                         }
                     }
-                    temp_help = String.Empty;
+                    code_bits = String.Empty;
 
                     // After the first decoded code of a block, every further code is looked up in
                     // the AC tables.
@@ -1140,20 +1140,20 @@ namespace LoCo.Src.FileManagement.OpenFormats
                                     int apply_w = w_big * 8 + w_small;
                                     int apply_h = h_big * 8 + h_small;
 
-                                    int ex4_to_x = (int)Math.Floor((double)w_big / 2.0);
-                                    int ex4_to_y = subsample_420 ? (int)Math.Floor((double)h_big / 2.0) : h_big;
+                                    int chroma_block_x = (int)Math.Floor((double)w_big / 2.0);
+                                    int chroma_block_y = subsample_420 ? (int)Math.Floor((double)h_big / 2.0) : h_big;
 
                                     // Chroma blocks are indexed in raster order over a grid half
                                     // as wide (and half as high in 4:2:0), rounded up, e.g. 5 Y
                                     // columns give 3 chroma columns.
-                                    int pos_BMP_X = ex4_to_x + ex4_to_y * (int)Math.Ceiling((double)width_ranged / (double)2);
+                                    int pos_BMP_X = chroma_block_x + chroma_block_y * (int)Math.Ceiling((double)width_ranged / (double)2);
 
                                     // Halving the pixel offset inside the MCU picks the chroma
                                     // sample shared by neighbouring pixels.
-                                    int ex4_to_xm = (int)Math.Floor((double)w_small / 2.0);
-                                    int ex4_to_xh = subsample_420 ? (int)Math.Floor((double)h_small / 2.0) : h_small;
+                                    int chroma_x = (int)Math.Floor((double)w_small / 2.0);
+                                    int chroma_y = subsample_420 ? (int)Math.Floor((double)h_small / 2.0) : h_small;
 
-                                    int pos_MCU_X = ex4_to_xm + ex4_to_xh * 8;
+                                    int pos_MCU_X = chroma_x + chroma_y * 8;
 
 
                                     if (apply_w < width && apply_h < height)
