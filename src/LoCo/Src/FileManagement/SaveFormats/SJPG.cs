@@ -510,7 +510,7 @@ namespace LoCo.Src.FileManagement.SaveFormats
             ParallelData orig = e.Argument as ParallelData;
             List<int> data = orig.int_data;
             // Pre-sized to 64 so the coefficients can be assigned by index.
-            List<double> cosTable = new List<double>(new double[64]);
+            List<double> coefficients = new List<double>(new double[64]);
             
             for (int v = 0; v < 8; v++)
             {
@@ -536,10 +536,10 @@ namespace LoCo.Src.FileManagement.SaveFormats
                         table_sum += row_sum;
                     }
                     data_i_j = uValue * vValue * table_sum;
-                    cosTable[posVU] = data_i_j;
+                    coefficients[posVU] = data_i_j;
                 }
             }
-            dct_data_cd.TryAdd(orig.i, cosTable);
+            dct_data_cd.TryAdd(orig.i, coefficients);
             // Signal only after TryAdd, so that Wait returning means the result is visible.
             waitCountdown.Signal();
         }
@@ -626,7 +626,7 @@ namespace LoCo.Src.FileManagement.SaveFormats
         /// </summary>
         private List<double> DCT_2D(List<int> data)
         {
-            List<double> cosTable = new List<double>(new double[64]);
+            List<double> coefficients = new List<double>(new double[64]);
 
             for (int v = 0; v < 8; v++)
             {
@@ -650,10 +650,10 @@ namespace LoCo.Src.FileManagement.SaveFormats
                         table_sum += row_sum;
                     }
                     data_i_j = uValue * vValue * table_sum;
-                    cosTable[posVU] = data_i_j;
+                    coefficients[posVU] = data_i_j;
                 }
             }
-            return cosTable;
+            return coefficients;
         }
 
         /// <summary>
