@@ -799,8 +799,8 @@ namespace LoCo.Src.FileManagement.OpenFormats
             int width = imageInformation.general.width;
             int height = imageInformation.general.height;
 
-            int width_ranged = (int)Math.Ceiling((double)width / (double)8);
-            int height_ranged = (int)Math.Ceiling((double)height / (double)8);
+            int width_ranged = (int)Math.Ceiling((double)width / 8);
+            int height_ranged = (int)Math.Ceiling((double)height / 8);
 
             bool hasAdjustedWidth = false;
             bool hasAdjustedHeight = false;
@@ -922,8 +922,8 @@ namespace LoCo.Src.FileManagement.OpenFormats
             int width = imageInformation.general.width;
             int height = imageInformation.general.height;
 
-            int width_ranged = (int)Math.Ceiling((double)width / (double)8);
-            int height_ranged = (int)Math.Ceiling((double)height / (double)8);
+            int width_ranged = (int)Math.Ceiling((double)width / 8);
+            int height_ranged = (int)Math.Ceiling((double)height / 8);
 
             // Rounds up to an even count, e.g. 5 becomes 6, to match the 2x2 MCU grid.
             width_ranged += width_ranged % 2; // clean 
@@ -1032,7 +1032,6 @@ namespace LoCo.Src.FileManagement.OpenFormats
                     // coefficients, both in row-major order.
                     int position = y + x * MCUSize;
 
-                    double result1 = 0;
                     double result2 = 0;
 
                     for (int u = 0; u < MCUSize; u++)
@@ -1052,8 +1051,6 @@ namespace LoCo.Src.FileManagement.OpenFormats
                         result2 += result_temp1;
                     }
 
-                    result1 = result2;
-
                     result[position] = result2;
                 }
             }
@@ -1069,8 +1066,8 @@ namespace LoCo.Src.FileManagement.OpenFormats
             int width = imageInformation.general.width;
             int height = imageInformation.general.height;
 
-            int width_ranged = (int)Math.Ceiling((double)width / (double)8);
-            int height_ranged = (int)Math.Ceiling((double)height / (double)8);
+            int width_ranged = (int)Math.Ceiling((double)width / 8);
+            int height_ranged = (int)Math.Ceiling((double)height / 8);
 
             // Prepare structure
             YCbCr_matrix = new List<YCbCr_pixel>();
@@ -1123,9 +1120,8 @@ namespace LoCo.Src.FileManagement.OpenFormats
                 case SJPG.chromaSubsampling.subsample_422:
                 case SJPG.chromaSubsampling.subsample_420:
 
-                    int width_cCb_ranged = (int)Math.Ceiling((double)width_ranged / (double)2);
+                    int width_CbCr_ranged = (int)Math.Ceiling((double)width_ranged / 2);
                     bool subsample_420 = (options.subsample == SJPG.chromaSubsampling.subsample_420);
-                    int height_cCr_ranged = (subsample_420 ? (int)Math.Ceiling((double)height_ranged / (double)2) : height_ranged);
 
                     int jump_by = subsample_420 ? 2 : 1;
                     for (int h_big = 0; h_big < height_ranged; h_big += jump_by)
@@ -1140,18 +1136,18 @@ namespace LoCo.Src.FileManagement.OpenFormats
                                     int apply_w = w_big * 8 + w_small;
                                     int apply_h = h_big * 8 + h_small;
 
-                                    int chroma_block_x = (int)Math.Floor((double)w_big / 2.0);
-                                    int chroma_block_y = subsample_420 ? (int)Math.Floor((double)h_big / 2.0) : h_big;
+                                    int chroma_block_x = (int)Math.Floor(w_big / 2.0);
+                                    int chroma_block_y = subsample_420 ? (int)Math.Floor(h_big / 2.0) : h_big;
 
                                     // Chroma blocks are indexed in raster order over a grid half
                                     // as wide (and half as high in 4:2:0), rounded up, e.g. 5 Y
                                     // columns give 3 chroma columns.
-                                    int pos_BMP_X = chroma_block_x + chroma_block_y * (int)Math.Ceiling((double)width_ranged / (double)2);
+                                    int pos_BMP_X = chroma_block_x + chroma_block_y * width_CbCr_ranged;
 
                                     // Halving the pixel offset inside the MCU picks the chroma
                                     // sample shared by neighbouring pixels.
-                                    int chroma_x = (int)Math.Floor((double)w_small / 2.0);
-                                    int chroma_y = subsample_420 ? (int)Math.Floor((double)h_small / 2.0) : h_small;
+                                    int chroma_x = (int)Math.Floor(w_small / 2.0);
+                                    int chroma_y = subsample_420 ? (int)Math.Floor(h_small / 2.0) : h_small;
 
                                     int pos_MCU_X = chroma_x + chroma_y * 8;
 

@@ -217,11 +217,11 @@ namespace LoCo.Src.FileManagement.SaveFormats
                 // Raw size in bytes, for example 100 x 100 x (24 / 8) = 30,000. A bitDepth below 8
                 // makes this 0.
                 long dataSize_before = imageInformation.general.width * imageInformation.general.height*(imageInformation.general.bitDepth / 8);
-                test.compressRatio_data = (double)dataSize_before/(double)datasize;
+                test.compressRatio_data = (double)dataSize_before/datasize;
                 // Ratio to the source file size on disk, while compressRatio_data compares against
                 // raw pixel data.
-                test.compressRatio_file = (double)imageInformation.general.size / (double)fi.Length;
-                test.spaceSavings = (1 - ((double)fi.Length / (double)imageInformation.general.size))*100;
+                test.compressRatio_file = (double)imageInformation.general.size / fi.Length;
+                test.spaceSavings = (1 - ((double)fi.Length / imageInformation.general.size))*100;
                 Src.Debug.Log.Add("SaveFile - JPG - Test Result filled", Src.Debug.Log.MSG_TYPE.message);
             }
             Src.Debug.Log.Add("SaveFile - JPG - Image saved successfully", Src.Debug.Log.MSG_TYPE.message);
@@ -289,8 +289,8 @@ namespace LoCo.Src.FileManagement.SaveFormats
                             {
                                 // With odd widths the last column has no partner and is copied
                                 // unchanged.
-                                newData.Cb.Add((byte)data.Cb[pos]);
-                                newData.Cr.Add((byte)data.Cr[pos]);
+                                newData.Cb.Add(data.Cb[pos]);
+                                newData.Cr.Add(data.Cr[pos]);
                             }
                         }
                         catch(Exception e)
@@ -517,7 +517,6 @@ namespace LoCo.Src.FileManagement.SaveFormats
                 for (int u = 0; u < 8; u++)
                 {
                     int posVU = u + v * 8;
-                    double data_i_j = 0.0;
                     // Orthonormal DCT scale: sqrt(1/8) for the zero frequency and sqrt(2/8)
                     // otherwise. A flat block of value c gives DC = 1/8 * 64c = 8c and zero AC.
                     double uValue = u == 0 ? Math.Sqrt(0.125) : Math.Sqrt(0.25);
@@ -535,8 +534,7 @@ namespace LoCo.Src.FileManagement.SaveFormats
                         }
                         table_sum += row_sum;
                     }
-                    data_i_j = uValue * vValue * table_sum;
-                    coefficients[posVU] = data_i_j;
+                    coefficients[posVU] = uValue * vValue * table_sum;
                 }
             }
             dct_data_cd.TryAdd(orig.i, coefficients);
@@ -633,7 +631,6 @@ namespace LoCo.Src.FileManagement.SaveFormats
                 for (int u = 0; u < 8; u++)
                 {
                     int posVU = u + v * 8;
-                    double data_i_j = 0.0;
                     double uValue = u == 0 ? Math.Sqrt(0.125) : Math.Sqrt(0.25);
                     double vValue = v == 0 ? Math.Sqrt(0.125) : Math.Sqrt(0.25);
                     double table_sum = 0.0;
@@ -649,8 +646,7 @@ namespace LoCo.Src.FileManagement.SaveFormats
                         }
                         table_sum += row_sum;
                     }
-                    data_i_j = uValue * vValue * table_sum;
-                    coefficients[posVU] = data_i_j;
+                    coefficients[posVU] = uValue * vValue * table_sum;
                 }
             }
             return coefficients;
@@ -666,18 +662,15 @@ namespace LoCo.Src.FileManagement.SaveFormats
 
             foreach (List<double> dct_data in dct_data_y)
             {
-                List<double> dataI = dct_data;
-                q_data_y.Add(QuantizationTables.GetQ_data(dataI, options.qtype, true));
+                q_data_y.Add(QuantizationTables.GetQ_data(dct_data, options.qtype, true));
             }
             foreach (List<double> dct_data in dct_data_Cb)
             {
-                List<double> dataI = dct_data;
-                q_data_Cb.Add(QuantizationTables.GetQ_data(dataI, options.qtype, false));
+                q_data_Cb.Add(QuantizationTables.GetQ_data(dct_data, options.qtype, false));
             }
             foreach (List<double> dct_data in dct_data_Cr)
             {
-                List<double> dataI = dct_data;
-                q_data_Cr.Add(QuantizationTables.GetQ_data(dataI, options.qtype, false));
+                q_data_Cr.Add(QuantizationTables.GetQ_data(dct_data, options.qtype, false));
             }
 
             dct_data_y.Clear();
@@ -858,12 +851,10 @@ namespace LoCo.Src.FileManagement.SaveFormats
             file.Write(tag.value);
             file.Write(lenght.value);
             file.Write(firstBits.value);
-            int i;
             ByteArray tmp;
             foreach(int el in HelpFunctions.GetZigZagFrom_8x8(QuantizationTables.GetQTable(options.qtype, true)))
             {
-                i = el;
-                tmp = new ByteArray(1, (ulong)i);
+                tmp = new ByteArray(1, (ulong)el);
                 file.Write(tmp.value);
             }
             file.Write(tag.value);
@@ -871,8 +862,7 @@ namespace LoCo.Src.FileManagement.SaveFormats
             file.Write(secondBits.value);
             foreach (int el in HelpFunctions.GetZigZagFrom_8x8(QuantizationTables.GetQTable(options.qtype, false)))
             {
-                i = el;
-                tmp = new ByteArray(1, (ulong)i);
+                tmp = new ByteArray(1, (ulong)el);
                 file.Write(tmp.value);
             }
 
@@ -1023,15 +1013,7 @@ namespace LoCo.Src.FileManagement.SaveFormats
         /// </summary>
         private void WriteDHT(BinaryWriter file, DHT.dhtType type)
         {
-            List<List<byte>> list;
-            if (options.optimal)
-            {
-                list = DHT.GetDHT(type, options.optimal);
-            }
-            else
-            {
-                list = DHT.GetDHT(type,options.optimal);
-            }
+            List<List<byte>> list = DHT.GetDHT(type, options.optimal);
             for (int i = 0; i < 16; i++)
             {
                 ByteArray val;
@@ -1100,9 +1082,6 @@ namespace LoCo.Src.FileManagement.SaveFormats
         private void FillToRightSize()
         {
             Src.Debug.Log.Add("SaveFile - JPG - FillToRightSize - Initializing", Src.Debug.Log.MSG_TYPE.message);
-            int widthMCU = (int)Math.Ceiling((double)imageInformation.general.width / 8);
-            int heightMCU = (int)Math.Ceiling((double)imageInformation.general.height / 8);
-
             switch (options.subsample)
             {
                 case chromaSubsampling.subsample_444:

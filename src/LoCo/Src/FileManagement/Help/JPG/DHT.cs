@@ -1161,8 +1161,7 @@ namespace LoCo.Src.FileManagement.Help.JPG
                 }
 
                 ht.rBranch = new HuffTable();  // rBranch
-                // The fresh node's binary is empty, so this is the parent's code followed by "1".
-                ht.rBranch.binary = ht.rBranch.binary + ht.binary + "1";
+                ht.rBranch.binary = ht.binary + "1";
                 counter = GoTree(ht.rBranch, table, type, fill, maxCounter, counter, level + 1);
             }
 
@@ -1267,7 +1266,7 @@ namespace LoCo.Src.FileManagement.Help.JPG
                         {
                             // This is each symbol's share of all counted occurrences. Example: 30
                             // of 120 gives 0.25.
-                            float percentage = (float)pair.Value / (float)sum;      // counter / allsum 
+                            float percentage = (float)pair.Value / sum;      // counter / allsum 
 
                             if (percentage < minPercentage)
                             {
@@ -1282,7 +1281,7 @@ namespace LoCo.Src.FileManagement.Help.JPG
                     {
                         foreach (KeyValuePair<int, int> pair in analyze_CbCr_DC)
                         {
-                            float percentage = (float)pair.Value / (float)sum;      // counter / allsum 
+                            float percentage = (float)pair.Value / sum;      // counter / allsum 
 
                             if (percentage < minPercentage)
                             {
@@ -1297,7 +1296,7 @@ namespace LoCo.Src.FileManagement.Help.JPG
                     {
                         foreach (KeyValuePair<string, int> pair in analyze_Y_AC)
                         {
-                            float percentage = (float)pair.Value / (float)sum;      // counter / allsum 
+                            float percentage = (float)pair.Value / sum;      // counter / allsum 
 
                             if (percentage < minPercentage)
                             {
@@ -1312,7 +1311,7 @@ namespace LoCo.Src.FileManagement.Help.JPG
                     {
                         foreach (KeyValuePair<string, int> pair in analyze_CbCr_AC)
                         {
-                            float percentage = (float)pair.Value / (float)sum;      // counter / allsum 
+                            float percentage = (float)pair.Value / sum;      // counter / allsum 
 
                             if (percentage < minPercentage)
                             {

@@ -116,7 +116,7 @@ namespace LoCo.Src.FileManagement.Help.JPG
                 {
                     // Math.Round rounds halves to even by default, for example 2.5 becomes 2 and
                     // 3.5 becomes 4.
-                    result.Add((int)Math.Round(dct[u + v * 8] / (double)QTable[v, u]));
+                    result.Add((int)Math.Round(dct[u + v * 8] / QTable[v, u]));
                 }
             }
             return result;
