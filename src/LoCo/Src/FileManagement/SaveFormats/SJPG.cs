@@ -113,8 +113,7 @@ namespace LoCo.Src.FileManagement.SaveFormats
             this.options = (SaveOptions_JPEG)options;
 
             transformedColor = new List<YCbCr_pixel>();
-            // The 8 passed here matches DCT_CAP.
-            data = new JPG_Data(8);
+            data = new JPG_Data(DCT_CAP);
 
             dct_data_y = new List<List<double>>();
             dct_data_Cb = new List<List<double>>();
@@ -156,8 +155,8 @@ namespace LoCo.Src.FileManagement.SaveFormats
 
             // Ceiling division, for example 17 px gives 3 blocks, so partial edge blocks are
             // counted.
-            width_MCUs = (int)Math.Ceiling((double)imageInformation.general.width / 8);
-            height_MCUs = (int)Math.Ceiling((double)imageInformation.general.height / 8);
+            width_MCUs = (int)Math.Ceiling((double)imageInformation.general.width / DCT_CAP);
+            height_MCUs = (int)Math.Ceiling((double)imageInformation.general.height / DCT_CAP);
             
             currentProgress = progress.colorTransform;
             if (progressForm != null)
@@ -256,7 +255,7 @@ namespace LoCo.Src.FileManagement.SaveFormats
         private void Downsampling(chromaSubsampling subsample)
         {
             Src.Debug.Log.Add("SaveFile - JPG - Downsampling - Initializing", Src.Debug.Log.MSG_TYPE.message);
-            JPG_Data newData = new JPG_Data(8);
+            JPG_Data newData = new JPG_Data(DCT_CAP);
             if (subsample == chromaSubsampling.subsample_444)
             {
                 newData = data;

@@ -9,8 +9,7 @@ namespace LoCo.Src.FileManagement.Help.JPG
     public class JPG_Data
     {
         /// <summary>
-        /// Block side length used for counting and cutting blocks; GetMatrix still divides by a
-        /// fixed 8 for the block counts, so it is consistent only when this is 8.
+        /// Block side length used for counting and cutting blocks.
         /// </summary>
         readonly int DCT_CAP;
 
@@ -90,8 +89,8 @@ namespace LoCo.Src.FileManagement.Help.JPG
             }
             
             // nepřevyšovat buňky
-            int n_width = (int)Math.Ceiling(width / 8.0);
-            int n_height = (int)Math.Ceiling(height / 8.0);
+            int n_width = (int)Math.Ceiling((double)width / DCT_CAP);
+            int n_height = (int)Math.Ceiling((double)height / DCT_CAP);
 
             // margin
             int patch_mod;
