@@ -134,8 +134,6 @@ namespace LoCo.Src.Debug
                         }
                         file.WriteLine(tmp);
                     }
-
-                    file.Close();
                 }
             }
             catch (Exception e)
