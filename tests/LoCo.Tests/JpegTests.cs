@@ -200,7 +200,7 @@ namespace LoCo.Tests
         {
             Func<int, int, int, int, double> basis = (x, y, u, v) =>
                 Math.Cos(Math.PI * u * (2 * (x % 8) + 1) / 16) * Math.Cos(Math.PI * v * (2 * (y % 8) + 1) / 16);
-            int luma = HelpPosition(20), chroma = HelpPosition(16);
+            int luma = RowMajorIndex(20), chroma = RowMajorIndex(16);
             ImageInformation image = Png("zeros", (x, y) =>
             {
                 double Y = 128 + 20 * basis(x, y, luma % 8, luma / 8);
@@ -215,10 +215,10 @@ namespace LoCo.Tests
         }
 
         // Row-major index of the zig-zag position.
-        static int HelpPosition(int zigzagPosition)
+        static int RowMajorIndex(int zigzagPosition)
         {
             List<int> identity = Enumerable.Range(0, 64).ToList();
-            return LoCo.Src.FileManagement.Help.HelpFunctions.GetZigZagFrom_8x8(identity)[zigzagPosition];
+            return HelpFunctions.GetZigZagFrom_8x8(identity)[zigzagPosition];
         }
 
         static int Clamp(double value)
